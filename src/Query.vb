@@ -1,0 +1,15 @@
+Public Class Query
+    Private Sub BtRobot_Click(sender As Object, e As EventArgs) Handles btRobot.Click
+
+    End Sub
+
+    Private Sub BtReject_Click(sender As Object, e As EventArgs) Handles btReject.Click
+
+    End Sub
+
+    Private Sub Query_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        ' Outer size includes borders and title bar; design values give 1696 by 1058.
+        Me.Width = DataGridView1.Right + 30
+        Me.Height = DataGridView1.Bottom + 50
+    End Sub
+End Class
