@@ -180,6 +180,8 @@ Public Class Report
                 End If
             End With
         Next
+        ' Mono repaints no row whose style changes.
+        Me.Invalidate(True)
     End Sub
 
     Function Decrypt(ByVal cipherText As String,
