@@ -333,6 +333,7 @@ Public Class Report
             connStr = "Server=" + servernameReject + ";integrated security=SSPI;database=" + dbnameReject
         End If
         sql_connReject = New SqlConnection(connStr)
+        If My.Application.CommandLineArgs.Contains("query") Then Query.Show()
 
         Me.Width = Button1.Right + 30
         Me.Height = DataGridView1.Bottom + 50
