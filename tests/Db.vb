@@ -4,12 +4,14 @@
 Module Db
     ReadOnly Today As Date = Date.Today
 
-    ' A new working folder holding the Config.xml that ships with the program; form is then shown, so its Load runs there.
-    Function Open(Of T As Form)(form As T) As T
+    ' A new working folder holding the Config.xml that ships with the program; the form is made there and shown, so its
+    ' Load reads that Config.xml.
+    Function Open(Of T As Form)(make As Func(Of T)) As T
         Dim folder = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Directory.CreateDirectory(folder)
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Config.xml"), Path.Combine(folder, "Config.xml"))
         Directory.SetCurrentDirectory(folder)
+        Dim form = make()
         form.Show()
         Return form
     End Function
@@ -41,8 +43,8 @@ Module Db
 
     ' CP 01: two rejects, only the first verified on this computer (the second on another); CP 02: one reject,
     ' verified; and one reject of yesterday.
-    Function ReportWithRejects(Optional report As Report = Nothing) As Report
-        report = Open(If(report, New Report))
+    Function ReportWithRejects(Optional make As Func(Of Report) = Nothing) As Report
+        Dim report = Open(If(make, Function() New Report))
         report.ckAuto.Checked = False
         Execute(report.sql_conn, "delete from tblRejectCaseLog")
         Execute(report.sql_connReject, "delete from senzani_history")

@@ -2,7 +2,7 @@
 Public Class QueryTests
     <Fact>
     Sub RobotRunsTheSqlOnTheRobotDatabase()
-        Using report = ReportWithRejects(Global.JalveDor.My.MyProject.Forms.Report), query As New Query
+        Using report = ReportWithRejects(Function() Global.JalveDor.My.MyProject.Forms.Report), query As New Query
             query.Show()
             query.RichTextBox1.Text = "select Barcode from tblRejectCaseLog order by Barcode"
             query.btRobot.PerformClick()
@@ -13,7 +13,7 @@ Public Class QueryTests
 
     <Fact>
     Sub RejectRunsTheSqlOnTheRejectDatabase()
-        Using report = ReportWithRejects(Global.JalveDor.My.MyProject.Forms.Report), query As New Query
+        Using report = ReportWithRejects(Function() Global.JalveDor.My.MyProject.Forms.Report), query As New Query
             query.Show()
             query.RichTextBox1.Text = "select compname from senzani_history order by tglproduksi"
             query.btReject.PerformClick()

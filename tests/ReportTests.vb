@@ -1,7 +1,7 @@
 Public Class ReportTests
     <Fact>
     Sub LoadEncryptsPlainPasswordsAndReadsThemBack()
-        Using first = Open(New Report)
+        Using first = Open(Function() New Report)
             Dim config = File.ReadAllText("Config.xml")
             Assert.DoesNotContain("jalve-dor", config)
             Assert.Contains("<Password>", config)
