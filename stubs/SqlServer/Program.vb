@@ -5,6 +5,7 @@
 Module Program
     ReadOnly MariaHost As String = If(Environment.GetEnvironmentVariable("MARIADB_HOST"), "127.0.0.1")
     ReadOnly MariaPort As String = If(Environment.GetEnvironmentVariable("MARIADB_PORT"), "3306")
+    ReadOnly Collation As Byte() = {9, 4, &HD0, 0, &H34} ' SQL_Latin1_General_CP1_CI_AS
 
     Sub Main(args As String())
         Dim listener As New TcpListener(IPAddress.Loopback, If(args.Length > 0, CInt(args(0)), 1433))
@@ -125,7 +126,11 @@ Module Program
                                BVarChar(t, database)
                                BVarChar(t, "")
                            End Sub)
-            Token(w, &HE3, Sub(t) t.Write(New Byte() {7, 5, 9, 4, &HD0, 0, &H34, 0}))
+            Token(w, &HE3, Sub(t)
+                               t.Write(New Byte() {7, 5})
+                               t.Write(Collation)
+                               t.Write(CByte(0))
+                           End Sub)
             Token(w, &HE3, Sub(t)
                                t.Write(CByte(4))
                                BVarChar(t, packetSize.ToString())
@@ -173,7 +178,9 @@ Module Program
                                     Select Case types(i)
                                         Case &H68 : w.Write(CByte(1))
                                         Case &H6A : w.Write(New Byte() {17, Math.Min(38, If(schema(i).NumericPrecision, 38)), If(schema(i).NumericScale, 0)})
-                                        Case &HE7 : w.Write(New Byte() {&HFF, &HFF, 9, 4, &HD0, 0, &H34})
+                                        Case &HE7
+                                            w.Write(UShort.MaxValue)
+                                            w.Write(Collation)
                                         Case Else : w.Write(CByte(8))
                                     End Select
                                     BVarChar(w, r.GetName(i))
