@@ -24,8 +24,8 @@ Public Class Report
         Dim dt2 As New DataTable
         sda1.Fill(dt2)
 
-        For i As Int16 = 1 To dt1.Rows.Count
-            For j As Int16 = 1 To dt2.Rows.Count
+        For i As Int32 = 1 To dt1.Rows.Count
+            For j As Int32 = 1 To dt2.Rows.Count
                 With dt1.Rows(i - 1)
                     If .Item("Tanggal").ToString = dt2.Rows(j - 1).Item("Tanggal").ToString And
                         .Item("Waktu").ToString = dt2.Rows(j - 1).Item("Waktu").ToString And
@@ -66,7 +66,7 @@ Public Class Report
         dt3.Columns.Add("Reject")
         dt3.Columns.Add("Verified")
 
-        For i As Int16 = 1 To dt1.Rows.Count
+        For i As Int32 = 1 To dt1.Rows.Count
             Dim find = False
             For j As Int32 = 1 To dt3.Rows.Count
                 If dt1.Rows(i - 1).Item("CP").ToString = dt3.Rows(j - 1).Item("CP") Then
@@ -90,6 +90,7 @@ Public Class Report
                             dt2.Rows(k - 1).Item("Tanggal").ToString = dt1.Rows(j - 1).Item("Tanggal") And
                         dt2.Rows(k - 1).Item("Waktu").ToString = dt1.Rows(j - 1).Item("Waktu") Then
                             dt3.Rows(i - 1).Item("Verified") = Int(dt3.Rows(i - 1).Item("Verified")) + 1
+                            Exit For
                         End If
                     Next
                 End If
@@ -109,45 +110,48 @@ Public Class Report
             Exit Function
         End Try
 
-        If mode = FileMode.Create Then
-            'tulis header
-            For col As Integer = 0 To dg.Columns.Count - 1
-                If dg.Columns(col).Visible Then
-                    For c As Integer = 1 To dg.Columns(col).HeaderText.Replace(vbCrLf, "").Length
-                        fs.WriteByte(Asc(Microsoft.VisualBasic.Mid(dg.Columns(col).HeaderText.Replace(vbCrLf, ""), c, 1)) Xor var)
-                    Next
-                    If col <> dg.Columns.Count - 1 Then
-                        fs.WriteByte(Asc(",") Xor var) 'koma sbg pemisah
-                    End If
-                End If
-            Next
-            fs.WriteByte(Asc(vbCr) Xor var)                     'new line
-            fs.WriteByte(Asc(vbLf) Xor var)                     'new line
-        End If
-
-        If dg.RowCount = 0 Then
-            fs.Close()
-            Exit Function
-        End If
-        For row As Integer = 1 To dg.RowCount
-            For col As Integer = 0 To dg.Columns.Count - 1
-                If dg.Columns(col).Visible Then
-                    For c As Integer = 1 To dg(col, row - 1).Value.ToString.Length
-                        Dim s As Char = Microsoft.VisualBasic.Mid(dg(col, row - 1).Value.ToString, c, 1)
-                        If s = "," Then
-                            s = "."
+        Try
+            If mode = FileMode.Create Then
+                'tulis header
+                For col As Integer = 0 To dg.Columns.Count - 1
+                    If dg.Columns(col).Visible Then
+                        For c As Integer = 1 To dg.Columns(col).HeaderText.Replace(vbCrLf, "").Length
+                            fs.WriteByte(Asc(Microsoft.VisualBasic.Mid(dg.Columns(col).HeaderText.Replace(vbCrLf, ""), c, 1)) Xor var)
+                        Next
+                        If col <> dg.Columns.Count - 1 Then
+                            fs.WriteByte(Asc(",") Xor var) 'koma sbg pemisah
                         End If
-                        fs.WriteByte(Asc(s) Xor var)
-                    Next
-                    If col <> dg.Columns.Count - 1 Then
-                        fs.WriteByte(Asc(",") Xor var) 'koma sbg pemisah
                     End If
-                End If
+                Next
+                fs.WriteByte(Asc(vbCr) Xor var)                     'new line
+                fs.WriteByte(Asc(vbLf) Xor var)                     'new line
+            End If
+
+            If dg.RowCount = 0 Then
+                fs.Close()
+                Exit Function
+            End If
+            For row As Integer = 1 To dg.RowCount
+                For col As Integer = 0 To dg.Columns.Count - 1
+                    If dg.Columns(col).Visible Then
+                        For c As Integer = 1 To dg(col, row - 1).Value.ToString.Length
+                            Dim s As Char = Microsoft.VisualBasic.Mid(dg(col, row - 1).Value.ToString, c, 1)
+                            If s = "," Then
+                                s = "."
+                            End If
+                            fs.WriteByte(Asc(s) Xor var)
+                        Next
+                        If col <> dg.Columns.Count - 1 Then
+                            fs.WriteByte(Asc(",") Xor var) 'koma sbg pemisah
+                        End If
+                    End If
+                Next
+                fs.WriteByte(Asc(vbCr) Xor var)                     'new line
+                fs.WriteByte(Asc(vbLf) Xor var)                     'new line
             Next
-            fs.WriteByte(Asc(vbCr) Xor var)                     'new line
-            fs.WriteByte(Asc(vbLf) Xor var)                     'new line
-        Next
-        fs.Close()
+        Finally
+            fs.Close()
+        End Try
         res = True
         Return res
     End Function
@@ -173,7 +177,7 @@ Public Class Report
                 End If
             End With
         Next
-        For a As Int16 = 1 To DataGridView1.Rows.Count
+        For a As Int32 = 1 To DataGridView1.Rows.Count
             With DataGridView1
                 If .Item("VerifiedBerat", a - 1).Value.ToString = "" Then
                     .Rows(a - 1).DefaultCellStyle.BackColor = Color.Pink

@@ -19,6 +19,7 @@ Public Class ReportTests
     <Fact>
     Sub RefreshListsTodaysRejectsWithTheirVerificationAndCountsPerCP()
         Using report = ReportWithRejects()
+            PutVerified(report, My.Computer.Name, "02", Today.AddHours(10), "20.20")
             report.btRefresh.PerformClick()
             Dim rows = report.DataGridView1.Rows
             Assert.Equal(3, rows.Count)
@@ -47,6 +48,22 @@ Public Class ReportTests
             Assert.Equal({Color.Empty, Color.Pink, Color.Empty}, colours.ToArray())
             colours = From row As DataGridViewRow In report.DataGridView2.Rows Select row.DefaultCellStyle.BackColor
             Assert.Equal({Color.Pink, Color.Empty}, colours.ToArray())
+        End Using
+    End Sub
+
+    <Fact>
+    Sub RefreshAndColoursTakeMoreRejectsThanAShortCounts()
+        Using report = ReportWithRejects()
+            Execute(report.sql_conn, "delete from tblRejectCaseLog")
+            PutReject(report, 1, "01", Today.AddHours(8), "10.50")
+            For i = 1 To 15
+                Execute(report.sql_conn, "insert into tblRejectCaseLog select * from tblRejectCaseLog")
+            Next
+            report.btRefresh.PerformClick()
+            Assert.Equal(32768, report.DataGridView1.Rows.Count)
+            Assert.Equal({"32768", "32768"}, {report.DataGridView2.Rows(0).Cells("Reject").Value, report.DataGridView2.Rows(0).Cells("Verified").Value})
+            Pump(60, Function() Not report.tmColor.Enabled)
+            Assert.False(report.tmColor.Enabled)
         End Using
     End Sub
 
