@@ -101,7 +101,6 @@ Public Class Report
     End Sub
 
     Function save_csv(ByVal filename As String, ByVal dg As DataGridView, ByVal mode As FileMode, ByVal var As Byte) As Boolean
-        Dim res As Boolean = False
         Dim fs As FileStream
         Try
             fs = New FileStream(filename, mode)
@@ -152,8 +151,7 @@ Public Class Report
         Finally
             fs.Close()
         End Try
-        res = True
-        Return res
+        Return True
     End Function
 
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
