@@ -289,9 +289,6 @@ Public Class Report
         Dim cipherText As String
         cipherText = Convert.ToBase64String(cipherTextBytes)
 
-        If ToInteger = True Then
-        End If
-
         Return cipherText
     End Function
 
